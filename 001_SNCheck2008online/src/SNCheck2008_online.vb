@@ -151,7 +151,7 @@ Public Class SNCheck2008_online
 
         Dim sSNHE As String
         'decrypt the key
-        sSNHE = IHSsec.Decrypt(Trim(sSN), PRODUCTKEYCODE)
+        sSNHE = IHSsec.Decrypt(Strings.Trim(sSN), PRODUCTKEYCODE)
 
         If sSNHE <> "ERR" Then
             sSN = sSNHE
