@@ -32,10 +32,10 @@ Public Class MailServer
     End Sub
 
     ''' <summary>
-    ''' Recipient and decoded subject of each message received so far.
+    ''' Recipient and decoded subject of each message received so far, oldest first.
     ''' </summary>
     Public Function Received() As List(Of KeyValuePair(Of String, String))
-        Return Directory.GetFiles(Path.Combine(Maildir, "new")).Select(Function(f) File.ReadAllText(f)).Select(
+        Return Directory.GetFiles(Path.Combine(Maildir, "new")).OrderBy(Function(f) File.GetLastWriteTimeUtc(f)).Select(Function(f) File.ReadAllText(f)).Select(
             Function(m) New KeyValuePair(Of String, String)(Header(m, "X-RcptTo"), DecodeWords(Header(m, "Subject")))).ToList()
     End Function
 
