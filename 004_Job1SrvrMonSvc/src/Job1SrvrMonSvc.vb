@@ -209,9 +209,11 @@ Public Class Job1SrvrMonSvc
             nStartupDelay = 5
         End If
         ' Both settings are in minutes. Example: the default 5 gives 300000 ms before the first
-        ' scan, and an EI of 15 gives 900000 ms between escalations.
+        ' scan, and an EI of 15 gives 900000 ms between escalations, of silent machines and of
+        ' file failures alike.
         MyCTimer.Interval = nStartupDelay * 60 * 1000
         MyDTimer.Interval = nEscalateInterval * 60 * 1000
+        MyBTimer.Interval = nEscalateInterval * 60 * 1000
 
         MyCTimer.Enabled = True
 
@@ -463,11 +465,11 @@ aftercrap:
                 nFutureYMon += 1
             End While
 
-            ' Only times of day are compared; the report's date is not part of t1 or t2. Now is
-            ' truncated to the minute. With the 14:09:05 deadline, a scan at 14:09 still counts as
-            ' fresh and the one at 14:10 flags the machine.
-            Dim t1 As DateTime = TimeSerial(nNowHR, nNowMIN, 0)
-            Dim t2 As DateTime = TimeSerial(nFutureHr, nFutureMin, i)
+            ' The deadline's date and time are compared with now, truncated to the minute. With
+            ' the 14:09:05 deadline, a scan at 14:09 that day still counts as fresh and the one
+            ' at 14:10 flags the machine.
+            Dim t1 As DateTime = DateSerial(nNowY, nNowMO, nNowD) + New TimeSpan(nNowHR, nNowMIN, 0)
+            Dim t2 As DateTime = DateSerial(nFutureY, nFutureYMon, nFutureYesterday) + New TimeSpan(nFutureHr, nFutureMin, i)
 
             ' The report is stale. HandleEmails sends only the first alert per machine; later
             ' stale scans find the name in sReported and return.
@@ -784,8 +786,8 @@ done:
     End Sub
 
     ''' <summary>
-    ''' Sends the trouble-cleared notice. It blanks this machine's name in sReported. Every
-    ''' escalated row ("1") it finds sets sNotify, has its flag cleared and triggers compaction. The
+    ''' Sends the trouble-cleared notice. It blanks this machine's name in sReported and removes
+    ''' its row. Every escalated row ("1") it finds sets sNotify and has its flag cleared. The
     ''' escalation contacts get a second notice only when sNotify is set.
     ''' </summary>
     Private Sub HandleCCEmails()
@@ -815,6 +817,7 @@ done:
             End If
 
         Next
+        ClearReported()
 
         PostEventToSystemLog(0, "OBDANIA® Job-1 Server Monitoring Service--trble-cleared email send to " & sEmailAddresses1 & "--File: " & sInputFileNameExt & " Error:" & sErrorIs, 731)
         sSubject = "OBDANIA® JOB-1 Srvr Mon Svc Err Cleared On " & sThereMachineName
@@ -1805,7 +1808,7 @@ over:
                 .Subject = sSubjectLine
             End With
 
-            Dim smtpc As System.Net.Mail.SmtpClient = New System.Net.Mail.SmtpClient(sUseThisIP)
+            Dim smtpc As SmtpClient = New SmtpClient(sUseThisIP)
             smtpc.UseDefaultCredentials = True
 
             smtpc.Send(emsg)

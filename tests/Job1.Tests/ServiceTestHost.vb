@@ -18,18 +18,24 @@ Public Class MailServer
         For Each sSub As String In {"cur", "new", "tmp"}
             Directory.CreateDirectory(Path.Combine(Maildir, sSub))
         Next
+        If Listening() Then Throw New InvalidOperationException("Another server already listens on 127.0.0.1:25")
         server = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:25 -c aiosmtpd.handlers.Mailbox " & Maildir) With {.UseShellExecute = False})
         For nTry As Integer = 1 To 100
-            Try
-                Using client As New TcpClient("127.0.0.1", 25)
-                    Return
-                End Using
-            Catch ex As SocketException
-                Threading.Thread.Sleep(100)
-            End Try
+            If Listening() Then Return
+            Threading.Thread.Sleep(100)
         Next
         Throw New InvalidOperationException("aiosmtpd did not start on 127.0.0.1:25")
     End Sub
+
+    Private Shared Function Listening() As Boolean
+        Try
+            Using client As New TcpClient("127.0.0.1", 25)
+                Return True
+            End Using
+        Catch ex As SocketException
+            Return False
+        End Try
+    End Function
 
     ''' <summary>
     ''' Recipient and decoded subject of each message received so far, oldest first.
