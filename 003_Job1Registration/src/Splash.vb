@@ -13,7 +13,7 @@ Public Class Splash
     Const THISPRODUCTVER As String = "1.1.1"
     Const LICENSES As String = "1"
     Const WEARE As String = "GARRALIN, Incorporated"
-    Public fsc As SN_Check2008.SNCheck2008
+    Public fsc As SN_Check2008.SNCheck2008_online
     Public IHSSEC As SN_Check2008.IHSsecurityClass
     ''' <summary>
     ''' Encrypt and Decrypt both use this key, so files can only be read back with the key they were

@@ -109,16 +109,9 @@ Public Class Job1ServiceTests
     <Fact>
     Public Sub CorruptOrMissingConfigLogsItsEventAndEndsTheProcess()
         Dim sExe As String = GetType(Job1Service.Job1Service).Assembly.Location
-        folder = New ServiceFolder(ServiceFolder.Config("<L0-0>svc-a</L0-0>", "<EIP>127.0.0.1</EIP>"))
-        Assert.True(folder.RunUntilItEnds(sExe))
-        Assert.Equal({70, 71, 319}, folder.EventIds().Take(3))
-        folder = New ServiceFolder("<ID>OBDANIA®--Job-1</ID>" & vbLf & "<L0-45>Wca</L0-45>" & vbLf & "<EI>1</EI>" & vbLf)
-        Assert.True(folder.RunUntilItEnds(sExe))
-        Assert.Equal({70, 100}, folder.EventIds())
-        folder = New ServiceFolder("")
-        File.Delete(Path.Combine(folder.Root, ServiceFolder.CONFIGFOLDER, "Job1Service.cfg"))
-        Assert.True(folder.RunUntilItEnds(sExe))
-        Assert.Equal({70, 110}, folder.EventIds())
+        Assert.Equal({70, 71, 319}, ServiceFolder.EventsOfARunThatEnds(sExe, ServiceFolder.Config("<L0-0>svc-a</L0-0>")).Take(3))
+        Assert.Equal({70, 100}, ServiceFolder.EventsOfARunThatEnds(sExe, "<ID>OBDANIA®--Job-1</ID>" & vbLf & "<L0-45>Wca</L0-45>" & vbLf & "<EI>1</EI>" & vbLf))
+        Assert.Equal({70, 110}, ServiceFolder.EventsOfARunThatEnds(sExe, Nothing))
     End Sub
 
     <Fact>

@@ -112,13 +112,8 @@ Public Class Job1SrvrMonSvcTests
     <Fact>
     Public Sub CorruptOrMissingConfigLogsItsEventAndEndsTheProcess()
         Dim sExe As String = GetType(Job1SrvrMonSvc.Job1SrvrMonSvc).Assembly.Location
-        folder = New ServiceFolder(ServiceFolder.Config("<EI>30</EI>", "<EIP>127.0.0.1</EIP>"))
-        Assert.True(folder.RunUntilItEnds(sExe))
-        Assert.Equal({70, 319}, folder.EventIds())
-        folder = New ServiceFolder("")
-        File.Delete(Path.Combine(folder.Root, ServiceFolder.CONFIGFOLDER, "Job1Service.cfg"))
-        Assert.True(folder.RunUntilItEnds(sExe))
-        Assert.Equal({70, 110}, folder.EventIds())
+        Assert.Equal({70, 319}, ServiceFolder.EventsOfARunThatEnds(sExe, ServiceFolder.Config("<EI>30</EI>")))
+        Assert.Equal({70, 110}, ServiceFolder.EventsOfARunThatEnds(sExe, Nothing))
     End Sub
 
     <Fact>

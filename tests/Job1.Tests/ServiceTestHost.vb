@@ -134,15 +134,20 @@ Public Class ServiceFolder
     End Sub
 
     ''' <summary>
-    ''' Runs a service program under mono-service in this folder until it ends by itself.
+    ''' Runs a service program under mono-service in a new folder with this config (none for
+    ''' Nothing) until it ends by itself, and returns the events it wrote.
     ''' </summary>
-    Public Function RunUntilItEnds(ByVal sExe As String) As Boolean
-        Dim psi As New ProcessStartInfo("mono-service", "--no-daemon -d:" & Root & " -l:" & Path.Combine(Root, "svc.lock") & " " & sExe) With {.UseShellExecute = False}
+    Public Shared Function EventsOfARunThatEnds(ByVal sExe As String, ByVal sConfig As String) As List(Of Integer)
+        Dim folder As New ServiceFolder(If(sConfig, ""))
+        If sConfig Is Nothing Then File.Delete(Path.Combine(folder.Root, CONFIGFOLDER, "Job1Service.cfg"))
+        Dim psi As New ProcessStartInfo("mono-service", "--no-daemon -d:" & folder.Root & " -l:" & Path.Combine(folder.Root, "svc.lock") & " " & sExe) With {.UseShellExecute = False}
         Using p As Process = Process.Start(psi)
-            If p.WaitForExit(60000) Then Return True
-            p.Kill()
-            Return False
+            If Not p.WaitForExit(60000) Then
+                p.Kill()
+                Throw New TimeoutException(sExe & " did not end")
+            End If
         End Using
+        Return folder.EventIds()
     End Function
 End Class
 
