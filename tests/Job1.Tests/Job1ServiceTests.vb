@@ -47,12 +47,15 @@ Public Class Job1ServiceTests
     End Function
 
     <Fact>
-    Public Sub StartLoadsTheConfigAndWaitsTheStartupDelay()
+    Public Sub StartLoadsTheConfigAndPollingBeginsAfterTheStartupDelay()
         StartWith("<L0-0>svc-a</L0-0>")
         Assert.Equal({70, 71, 72}, folder.EventIds())
         Assert.Equal(60 * 60 * 1000.0, CType(FieldOf(service, "_MyCTimer"), Timers.Timer).Interval)
         Assert.Equal(30 * 1000.0, CType(FieldOf(service, "_MyATimer"), Timers.Timer).Interval)
         Assert.False(CType(FieldOf(service, "_MyATimer"), Timers.Timer).Enabled)
+        CallMember(service, "myCtimer_Elapsed", Nothing, Nothing)
+        Assert.Equal(233, folder.EventIds().Last())
+        Assert.True(CType(FieldOf(service, "_MyATimer"), Timers.Timer).Enabled)
     End Sub
 
     <Fact>

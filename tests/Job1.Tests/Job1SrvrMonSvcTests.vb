@@ -43,12 +43,15 @@ Public Class Job1SrvrMonSvcTests
     End Sub
 
     <Fact>
-    Public Sub StartLoadsTheConfigAndSetsTheTimers()
+    Public Sub StartLoadsTheConfigAndScanningBeginsAfterTheStartupDelay()
         Assert.Equal({70}, folder.EventIds())
         Assert.Equal(2 * 60 * 1000.0, CType(FieldOf(service, "_MyCTimer"), Timers.Timer).Interval)
         Assert.Equal(30 * 60 * 1000.0, CType(FieldOf(service, "_MyDTimer"), Timers.Timer).Interval)
         Assert.Equal(60 * 1000.0, CType(FieldOf(service, "_MyATimer"), Timers.Timer).Interval)
         Assert.True(CType(FieldOf(service, "_MyCTimer"), Timers.Timer).Enabled)
+        CallMember(service, "myCtimer_Elapsed", Nothing, Nothing)
+        Assert.Equal(233, folder.EventIds().Last())
+        Assert.True(CType(FieldOf(service, "_MyATimer"), Timers.Timer).Enabled)
     End Sub
 
     <Fact>
