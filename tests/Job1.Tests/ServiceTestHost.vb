@@ -59,17 +59,13 @@ Public Class MailServer
         Return Regex.Match(sMessage, "^" & sName & ": (.*(\r?\n[ \t].*)*)", RegexOptions.Multiline).Groups(1).Value.Trim()
     End Function
 
+    ''' <summary>
+    ''' Decodes the quoted-printable encoded words that Mono writes for a subject with non-ASCII text.
+    ''' </summary>
     Private Shared Function DecodeWords(ByVal sHeader As String) As String
-        Return Regex.Replace(Regex.Replace(sHeader, "\?=\s+=\?", "?==?"), "=\?([^?]+)\?([BbQq])\?([^?]*)\?=",
-            Function(w)
-                Dim bytes As Byte()
-                If w.Groups(2).Value.ToUpper() = "B" Then
-                    bytes = Convert.FromBase64String(w.Groups(3).Value)
-                Else
-                    bytes = Encoding.GetEncoding(28591).GetBytes(Regex.Replace(w.Groups(3).Value.Replace("_", " "), "=([0-9A-Fa-f]{2})", Function(h) ChrW(Convert.ToInt32(h.Groups(1).Value, 16))))
-                End If
-                Return Encoding.GetEncoding(w.Groups(1).Value).GetString(bytes)
-            End Function)
+        Return Regex.Replace(Regex.Replace(sHeader, "\?=\s+=\?", "?==?"), "=\?([^?]+)\?[Qq]\?([^?]*)\?=",
+            Function(w) Encoding.GetEncoding(w.Groups(1).Value).GetString(Encoding.GetEncoding(28591).GetBytes(
+                Regex.Replace(w.Groups(2).Value.Replace("_", " "), "=([0-9A-Fa-f]{2})", Function(h) ChrW(Convert.ToInt32(h.Groups(1).Value, 16))))))
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
