@@ -446,7 +446,7 @@ aftercrap:
             End While
 
             ' Minutes carry into hours the same way. Because the tests use > rather than >=, a
-            ' value left at exactly 60 goes to TimeSerial, which carries it into the next unit.
+            ' value left at exactly 60 goes to t2's TimeSpan, which carries it into the next unit.
             While nFutureMin > 60
                 nFutureMin -= 60
                 nFutureHr += 1
@@ -461,8 +461,9 @@ aftercrap:
             End While
 
             While nFutureYesterday > days_in_month(nFutureYMon - 1)
-                nFutureYesterday -= 1
-                nFutureYMon += 1
+                nFutureYesterday -= days_in_month(nFutureYMon - 1)
+                nFutureY += nFutureYMon \ 12
+                nFutureYMon = nFutureYMon Mod 12 + 1
             End While
 
             ' The deadline's date and time are compared with now, truncated to the minute. With

@@ -28,10 +28,10 @@ Public Class Job1SrvrMonSvcTests
     ''' <summary>
     ''' Writes a server's status file as Job1Service does, last reported at the given time.
     ''' </summary>
-    Private Sub Report(ByVal sServer As String, ByVal dWhen As DateTime)
+    Private Sub Report(ByVal sServer As String, ByVal dWhen As DateTime, Optional ByVal nInterval As Integer = 30)
         File.WriteAllText(Path.Combine(folder.Root, "mon", sServer & ".txt"), String.Join(vbCrLf, "<ID>OBDANIA®--Job-1</ID>",
             "<MN>" & sServer & "</MN>", "<DA>" & dWhen.Month & "/" & dWhen.Day & "/" & dWhen.Year & "</DA>",
-            "<TOD>" & dWhen.Hour & ":" & dWhen.Minute & ":" & dWhen.Second & "</TOD>", "<TI>30</TI>", "<0>Spooler = 1</0>", "<IDEnd>OBDANIA®--Job-1</IDEnd>", ""))
+            "<TOD>" & dWhen.Hour & ":" & dWhen.Minute & ":" & dWhen.Second & "</TOD>", "<TI>" & nInterval & "</TI>", "<0>Spooler = 1</0>", "<IDEnd>OBDANIA®--Job-1</IDEnd>", ""))
     End Sub
 
     Private Sub Scan()
@@ -68,6 +68,13 @@ Public Class Job1SrvrMonSvcTests
     <Fact>
     Public Sub ServerSilentSinceAnEarlierDayIsReported()
         Report("SERVER-A", Now.AddDays(-1).AddMinutes(5))
+        Scan()
+        Assert.Equal({ALERT}, mail.SubjectsTo("admin1@localhost"))
+    End Sub
+
+    <Fact>
+    Public Sub DeadlinePastTheYearsEndCarriesIntoJanuary()
+        Report("SERVER-A", New DateTime(Today.Year - 1, 12, 31, 23, 0, 0), 3600)
         Scan()
         Assert.Equal({ALERT}, mail.SubjectsTo("admin1@localhost"))
     End Sub
