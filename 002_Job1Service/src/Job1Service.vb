@@ -51,7 +51,7 @@ Public Class Job1Service
     ''' <summary>
     ''' Seconds between polls; the TI tag overrides it.
     ''' </summary>
-    Private nTimerInterval As Integer = 30000
+    Private nTimerInterval As Integer = 30
     Private bVerticalFormat As Boolean = False
     Private bRecenter As Boolean = False
     Private sEmailAddresses1 As String
@@ -198,12 +198,12 @@ Public Class Job1Service
                 End Select
                 sK = ShowServices(1, nIndex)
                 ' Built from a name only, so the controller addresses the local computer. An
-                ' unknown service name throws when CanStop is read and ends in the Catch with
+                ' unknown service name throws when Status is read and ends in the Catch with
                 ' state 2.
                 Dim sc As New ServiceController(sK)
-                ' Only CanStop = True counts as running. A stopped service reports False, and so
-                ' does a running one that does not accept stop requests.
-                If sc.CanStop = True Then
+                ' Every state but Stopped counts as running, also for a service that does not
+                ' accept stop requests.
+                If sc.Status <> ServiceControllerStatus.Stopped Then
                     ShowServices(4, nIndex) = 1
                     If bLastLightGreen(nIndex) = False Then
                         If bLoading = False Then
@@ -219,6 +219,7 @@ Public Class Job1Service
                     End If
                     bLastLightGreen(nIndex) = False
                 End If
+                sc.Close()
                 sc = Nothing
             Catch ex As Exception
                 ' bLastLightGreen keeps its old value, so a failed check neither sends nor cancels
@@ -276,6 +277,8 @@ Public Class Job1Service
         If nTimerInterval <= 0 Then nTimerInterval = 30
         If nEscalateInterval <= 0 Then nEscalateInterval = 30
         'set timer intervals
+        ' Each poll turns MyATimer back on when it ends, so polls never overlap.
+        MyATimer.AutoReset = False
         MyATimer.Interval = CDbl(nTimerInterval * 1000)
         MyBTimer.Interval = CDbl(nEscalateInterval * 60 * 1000)
         If nStartupDelay > 0 Then
@@ -368,7 +371,7 @@ Public Class Job1Service
             Loop
         Catch ex As Exception
             FileClose(4)
-            PostEventToSystemLog(2, "OBDANIA® Job-1 unable to read config file " & sBackupFilePathToLoad & vbCrLf & sLine & vbCrLf & Err.Description, 110)
+            PostEventToSystemLog(2, "OBDANIA® Job-1 unable to read config file " & CONFIGFILEPATH & vbCrLf & sLine & vbCrLf & Err.Description, 110)
             End
         End Try
         FileClose(4)
@@ -376,8 +379,8 @@ Public Class Job1Service
     ''' <summary>
     ''' Parses one config line of the form &lt;TAG&gt;value&lt;/TAG&gt;. The Static nOKNum1 keeps
     ''' the name of a tag whose closing tag has not been seen yet, so a value can span lines; it is
-    ''' empty between tag pairs. The opening line and the closing line of such a value each reach
-    ''' the Select below, with the text they carry.
+    ''' empty between tag pairs. Each line of such a value reaches the Select below, with the text
+    ''' it carries.
     ''' </summary>
     Private Sub ParseConfigData(ByVal sL As String)
         Static nOKNum1 As String
@@ -421,14 +424,17 @@ Public Class Job1Service
                 End If
                 ' if here, not an end-tag, so start parsing
                 FirstLT = InStr(sL, ">")
-                If FirstLT < 0 And (nOKNum1 = "" Or nOKNum1 = Nothing) Then
+                If FirstLT = 0 And (nOKNum1 = "" Or nOKNum1 = Nothing) Then
                     PostEventToSystemLog(2, "OBDANIA® Job-1 Services Monitoring config file is corrupt at line:" & vbCrLf & sLine, 160)
+                    Exit Sub
                 End If
+                ' A middle line of a value that spans lines has no tag and goes to the open tag.
+                If FirstLT = 0 Then sTagOnly = UCase$(nOKNum1) : GoTo EndLTandGT
                 sTagOnly = Mid$(sL, 2, FirstLT - 2) 'removes < and ">"
                 SecondLT = Len(sTagOnly)
                 If Mid$(sTagOnly, 1, 1) = "/" Then
                     'this is an end tag
-                    If UCase$(Mid$(sTagOnly, 2, Len(SecondLT - 1))) = UCase$(nOKNum1) Then
+                    If UCase$(Mid$(sTagOnly, 2, SecondLT - 1)) = UCase$(nOKNum1) Then
                         sTagOnly = nOKNum1  '</Tag>
                         nOKNum1 = ""        'reset nOKNum1 to indicate we're outside of the tag pair
                         sL = Mid$(sL, 1, Len(sL) - SecondLT - 2)
@@ -873,6 +879,9 @@ EndLTandGT:
         Catch ex As SmtpException
             PostEventToSystemLog(1, "OBDANIA® Job-1 Services Monitoring SMTP Exception " & ex.Message & Err.Description, 640)
             Return False
+        Finally
+            If smtp IsNot Nothing Then smtp.Dispose()
+            If mail IsNot Nothing Then mail.Dispose()
         End Try
         PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring-Email sent to " & sToaddress & Err.Description, 642)
         Return True
@@ -1032,7 +1041,6 @@ NextAttemptMgr2:
 
             If bEmailSuccess = True Then
                 PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "email was sent to " & sEmailAddresses1 & "--" & ShowServices(2, nindex) & " restarted", 972)
-                bEscalated = False
                 nAttempt = 0
             Else
                 If nAttempt <= 3 Then
@@ -1080,7 +1088,6 @@ NextEscEmailTo:
 
                 If bEmailSuccess = True Then
                     PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "Cancel escalation email was sent to " & sEscalateEmailAddress & "--" & ShowServices(2, nindex) & " restarted", 1017)
-                    bEscalated = False
                     nAttempt = 0
                     GoTo NextEscEmailTo2
                 Else

@@ -201,6 +201,7 @@ NoSave:
             FileOpen(nFC, sFilePath, OpenMode.Output, OpenAccess.Write, OpenShare.Default)
         Catch ex As Exception
             MsgBox("Main configuration file cannot be written--check your configuration and permissions.", MsgBoxStyle.Critical, Me.Text & " Error 61")
+            Exit Sub
         End Try
         Print(nFC, "<" & PRODUCTID & ">" & Chr(13) & Chr(10))
         ' Empty or Nothing fields are left out of the file, so they read back as unset.
@@ -350,13 +351,13 @@ NoSave:
                         End If
                     End If
                 End If
-                nPtr1 = InStr(sL, ">") : If nPtr1 < 0 And (sOpenTag = "" Or sOpenTag = Nothing) Then MsgBox("CAUTION: your config file is corrupt at line:" & vbCrLf & sHere, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "OBDANIA®--Job-1 (1319)")
+                nPtr1 = InStr(sL, ">") : If nPtr1 = 0 And (sOpenTag = "" Or sOpenTag = Nothing) Then MsgBox("CAUTION: your config file is corrupt at line:" & vbCrLf & sHere, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "OBDANIA®--Job-1 (1319)") : Exit Sub
                 ' Tag name between "<" and the first ">". For "<RF>abc</RF>", nPtr1 is 4 and sUC
-                ' is "RF". A line with no ">" gives Mid a negative length, which throws, and the
-                ' Catch below reports the line.
+                ' is "RF". A line with no ">" inside an open tag gives Mid a negative length, which
+                ' throws, and the Catch below reports the line.
                 sUC = Mid(sL, 2, nPtr1 - 2) : nPtr3 = Len(sUC)
                 If Mid(sUC, 1, 1) = "/" Then
-                    If UCase(Mid(sUC, 2, Len(nPtr3 - 1))) = UCase(sOpenTag) Then
+                    If UCase(Mid(sUC, 2, nPtr3 - 1)) = UCase(sOpenTag) Then
                         sUC = sOpenTag : sOpenTag = ""
                         sL = Mid(sL, 1, Len(sL) - nPtr3 - 2)
                         GoTo ParseData
@@ -444,7 +445,7 @@ ParseData:
                     If sTemp <> "ERR" Then sCustPwd = sTemp
                 ' An unknown tag is reported, but parsing of the remaining lines goes on.
                 Case Else
-                    MsgBox("Caution--your configuration file has an entry for " & sOpenTag & " that is not valid in this version of the Workshop or is corrupt", MsgBoxStyle.Critical, Me.Text & " (6109)")
+                    MsgBox("Caution--your configuration file has an entry for " & sKey & " that is not valid in this version of the Workshop or is corrupt", MsgBoxStyle.Critical, Me.Text & " (6109)")
             End Select
 
         Catch

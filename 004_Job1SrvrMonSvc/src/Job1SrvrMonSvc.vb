@@ -193,6 +193,8 @@ Public Class Job1SrvrMonSvc
         ' The scan runs every 60 seconds, but MyATimer is enabled only when the startup delay on
         ' MyCTimer expires.
         MyATimer.Interval = 60000
+        ' Each scan turns MyATimer back on when it ends, so scans never overlap.
+        MyATimer.AutoReset = False
         LoadConfigurationFromFile()
         ' The config must carry tag L0-45 with the value "Wca". If the file failed its header
         ' check or did not load, sServiceCheck(0) is still empty, and the service logs the problem
@@ -208,6 +210,8 @@ Public Class Job1SrvrMonSvc
         If nStartupDelay = 0 Then
             nStartupDelay = 5
         End If
+        ' A missing, zero or negative EI falls back to 30 minutes, as in Job1Service.
+        If nEscalateInterval <= 0 Then nEscalateInterval = 30
         ' Both settings are in minutes. Example: the default 5 gives 300000 ms before the first
         ' scan, and an EI of 15 gives 900000 ms between escalations, of silent machines and of
         ' file failures alike.
@@ -371,13 +375,13 @@ over:
 
             'Input Statement and File Header checks
             sLine = LineInput(4)
-            ' The first line must be exactly this header. On a mismatch the rest of the folder
-            ' waits for the next scan. The file stays open on channel 4 until the FileClose that
-            ' precedes the next FileOpen.
+            ' The first line must be exactly this header. On a mismatch the scan goes on with the
+            ' next file. The file stays open on channel 4 until the FileClose that precedes the
+            ' next FileOpen.
             If sLine <> "<ID>OBDANIA®--Job-1</ID>" Then  'bogus file, skip it and move on (in this thread)
                 PostEventToSystemLog(2, "OBDANIA® Job-1 Server Monitoring Service -- File " & sInputFileNameExt & " is not a valid Job1 File. (268)", 90)
                 HandleEmailsFileFail(sInputFileNameExt, sErrorIs & " (268)")
-                Exit For 'don't continue
+                Continue For
             End If
 
             ' ParseJob1Data fills sThereMachineName, sThereDate, sThereTOD and nThereTimerInterval
@@ -788,8 +792,8 @@ done:
 
     ''' <summary>
     ''' Sends the trouble-cleared notice. It blanks this machine's name in sReported and removes
-    ''' its row. Every escalated row ("1") it finds sets sNotify and has its flag cleared. The
-    ''' escalation contacts get a second notice only when sNotify is set.
+    ''' its row. If that row was escalated ("1"), it sets sNotify. The escalation contacts get a
+    ''' second notice only when sNotify is set.
     ''' </summary>
     Private Sub HandleCCEmails()
 
@@ -809,12 +813,11 @@ done:
         For i = 0 To nReported
             If sReported(i, 0) = sThereMachineName Then
                 sReported(i, 0) = ""
-            End If
 
-            If sReported(i, 1) = "1" Then ' if this one is escalated
-                sNotify = True
-                sReported(i, 1) = "" ' return to false
-                ClearReported()
+                If sReported(i, 1) = "1" Then ' if this one is escalated
+                    sNotify = True
+                    sReported(i, 1) = "" ' return to false
+                End If
             End If
 
         Next
@@ -997,9 +1000,9 @@ sInputFileNameExt & " Error:" & sErrorIs, 7411)
                 Exit While
             Else
                 If i > 3 Then
-                    Continue While
+                    Exit While
                 Else
-                    GoTo nextaddress
+                    Continue While   'try again--same address
                 End If
             End If
         End While
@@ -1209,14 +1212,17 @@ nextaddress:
                     End If
                 End If
                 nStart = InStr(sL, ">") 'if nstart>1 a new tag is starting
-                If nStart < 0 And (sLastTag = "" Or sLastTag = Nothing) Then
+                If nStart = 0 And (sLastTag = "" Or sLastTag = Nothing) Then
                     PostEventToSystemLog(2, "OBDANIA® Job-1 Server Monitoring Service -- File " & sInputFileNameExt & " is corrupt at line:" & vbCrLf & sHold, 160)
+                    Return ""
                 End If
+                ' A middle line of a value that spans lines has no tag and goes to the open tag.
+                If nStart = 0 Then sTag = UCase(sLastTag) : GoTo over
                 sTag = Mid(sL, 2, nStart - 2)
                 nEnd = Len(sTag)
 
                 If Mid(sTag, 1, 1) = "/" Then
-                    If UCase(Mid(sTag, 2, Len(nEnd - 1))) = UCase(sLastTag) Then 'found closing tag on same line
+                    If UCase(Mid(sTag, 2, nEnd - 1)) = UCase(sLastTag) Then 'found closing tag on same line
                         sTag = sLastTag
                         sLastTag = ""
                         sL = Mid(sL, 1, Len(sL) - nEnd - 2) 'chop oof closing tag, leaving residual value
@@ -1321,7 +1327,7 @@ theend:
             list(0) = 4
             FileClose(list)
 
-            PostEventToSystemLog(2, "OBDANIA® Job-1 unable to read config file " & sBackupFilePathToLoad & vbCrLf & sK & vbCrLf & Err.Description, 110)
+            PostEventToSystemLog(2, "OBDANIA® Job-1 unable to read config file " & CONFIGFILEPATH & vbCrLf & sK & vbCrLf & Err.Description, 110)
             End
 
         End Try
@@ -1382,14 +1388,17 @@ theend:
                     End If
                 End If
                 nStart = InStr(sL, ">") 'if nstart>1 a new tag is starting
-                If nStart < 0 And (sLastTag = "" Or sLastTag = Nothing) Then
+                If nStart = 0 And (sLastTag = "" Or sLastTag = Nothing) Then
                     PostEventToSystemLog(2, "OBDANIA® Job-1 Services Monitoring config file is corrupt at line:" & vbCrLf & sHold, 160)
+                    Exit Sub
                 End If
+                ' A middle line of a value that spans lines has no tag and goes to the open tag.
+                If nStart = 0 Then sTag = UCase(sLastTag) : GoTo over
                 sTag = Mid(sL, 2, nStart - 2)
                 nEnd = Len(sTag)
 
                 If Mid(sTag, 1, 1) = "/" Then
-                    If UCase(Mid(sTag, 2, Len(nEnd - 1))) = UCase(sLastTag) Then 'found closing tag on same line
+                    If UCase(Mid(sTag, 2, nEnd - 1)) = UCase(sLastTag) Then 'found closing tag on same line
                         sTag = sLastTag
                         sLastTag = ""
                         sL = Mid(sL, 1, Len(sL) - nEnd - 2) 'chop oof closing tag, leaving residual value
@@ -1813,6 +1822,8 @@ over:
             smtpc.UseDefaultCredentials = True
 
             smtpc.Send(emsg)
+            smtpc.Dispose()
+            emsg.Dispose()
         Catch FormatExcep As FormatException
             PostEventToSystemLog(1, "OBDANIA® Job-1 Server Monitoring Serivce Format Exception " & FormatExcep.Message & Err.Description, 635)
             Return False

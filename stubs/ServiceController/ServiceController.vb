@@ -12,22 +12,28 @@ Public Class ServiceController
     End Sub
 
     ''' <summary>
-    ''' True while the service's process is alive, False once it has ended. Throws
+    ''' Running while the service's process is alive, Stopped once it has ended. Throws
     ''' InvalidOperationException for a service that has no pid file.
     ''' </summary>
-    Public ReadOnly Property CanStop As Boolean
+    Public ReadOnly Property Status As System.ServiceProcess.ServiceControllerStatus
         Get
             Dim sPidFile As String = Path.Combine(ServicesFolder(), sServiceName & ".pid")
             If Not File.Exists(sPidFile) Then
                 Throw New InvalidOperationException("Service " & sServiceName & " was not found on computer '.'.")
             End If
             Try
-                Return Not Process.GetProcessById(CInt(Val(File.ReadAllText(sPidFile)))).HasExited
+                Return If(Process.GetProcessById(CInt(Val(File.ReadAllText(sPidFile)))).HasExited, System.ServiceProcess.ServiceControllerStatus.Stopped, System.ServiceProcess.ServiceControllerStatus.Running)
             Catch ex As ArgumentException
-                Return False
+                Return System.ServiceProcess.ServiceControllerStatus.Stopped
             End Try
         End Get
     End Property
+
+    ''' <summary>
+    ''' The stand-in holds no handle to release.
+    ''' </summary>
+    Public Sub Close()
+    End Sub
 
     Public Shared Function GetServices() As ServiceController()
         If Not Directory.Exists(ServicesFolder()) Then Return New ServiceController() {}

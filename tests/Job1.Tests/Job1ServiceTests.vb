@@ -56,6 +56,16 @@ Public Class Job1ServiceTests
         CallMember(service, "myCtimer_Elapsed", Nothing, Nothing)
         Assert.Equal(233, folder.EventIds().Last())
         Assert.True(CType(FieldOf(service, "_MyATimer"), Timers.Timer).Enabled)
+        ' Each poll turns the timer back on itself, so a slow poll is not overlapped by the next.
+        Assert.False(CType(FieldOf(service, "_MyATimer"), Timers.Timer).AutoReset)
+        ' Without TI the polls are 30 seconds apart, and each line of a value that spans lines is kept.
+        StopTimers(service)
+        folder = New ServiceFolder(ServiceFolder.Config("<L0-45>Wca</L0-45>", "<CALL>Call the help desk", " at 555-0100 on weekdays", " or mail help@localhost</CALL>"))
+        service = New Job1Service.Job1Service()
+        CallMember(service, "OnStart", CObj(New String() {}))
+        Assert.Equal(30 * 1000.0, CType(FieldOf(service, "_MyATimer"), Timers.Timer).Interval)
+        Assert.Equal("Call the help desk at 555-0100 on weekdays or mail help@localhost", FieldOf(service, "sCallSupportInfo"))
+        Assert.Equal({70, 71, 72}, folder.EventIds())
     End Sub
 
     <Fact>
@@ -94,6 +104,14 @@ Public Class Job1ServiceTests
         Poll()
         Assert.Equal({"OBDANIA® JOB-1 Monitored Service Has Stopped", "OBDANIA® JOB-1 Monitored Service Has Restarted"}, mail.SubjectsTo("admin1@localhost"))
         Assert.False(CType(FieldOf(service, "_MyBTimer"), Timers.Timer).Enabled)
+        Assert.Empty(mail.SubjectsTo("boss@localhost"))
+        ' Once escalated, the escalation contacts are told of the restart too.
+        ServiceFolder.EndService(StartService("svc-a"))
+        Poll()
+        CallMember(service, "myBtimer_Elapsed", Nothing, Nothing)
+        StartService("svc-a")
+        Poll()
+        Assert.Equal({"OBDANIA® JOB-1 ESCALATION!  A monitored service has stopped on ", "OBDANIA® JOB-1 Monitored Service Has Restarted"}, mail.SubjectsTo("boss@localhost"))
     End Sub
 
     <Fact>

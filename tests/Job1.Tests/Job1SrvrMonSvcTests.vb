@@ -52,6 +52,14 @@ Public Class Job1SrvrMonSvcTests
         CallMember(service, "myCtimer_Elapsed", Nothing, Nothing)
         Assert.Equal(233, folder.EventIds().Last())
         Assert.True(CType(FieldOf(service, "_MyATimer"), Timers.Timer).Enabled)
+        ' Each scan turns the timer back on itself, so a slow scan is not overlapped by the next.
+        Assert.False(CType(FieldOf(service, "_MyATimer"), Timers.Timer).AutoReset)
+        ' Without EI the service still starts, and escalates after 30 minutes.
+        StopTimers(service)
+        folder = New ServiceFolder(GOODCONFIG.Replace("<EI>30</EI>", ""))
+        service = New Job1SrvrMonSvc.Job1SrvrMonSvc()
+        service.SetupService()
+        Assert.Equal(30 * 60 * 1000.0, CType(FieldOf(service, "_MyDTimer"), Timers.Timer).Interval)
     End Sub
 
     <Fact>
@@ -105,13 +113,29 @@ Public Class Job1SrvrMonSvcTests
         Scan()
         Assert.Equal({ALERT, CLEARED, ALERT, ESCALATION, CLEARED}, mail.SubjectsTo("admin1@localhost"))
         Assert.Equal({ESCALATION, "OBDANIA® JOB-1 Server Monitoring Service -- Trouble has cleared on SERVER-A"}, mail.SubjectsTo("boss@localhost"))
+        ' Another server clearing leaves SERVER-A's escalation standing.
+        mail.Clear()
+        Report("SERVER-A", Now.AddMinutes(-3))
+        Scan()
+        Escalate()
+        Report("SERVER-B", Now.AddMinutes(-3))
+        Scan()
+        Report("SERVER-B", Now)
+        Scan()
+        Report("SERVER-A", Now)
+        Scan()
+        Assert.Equal({ESCALATION, "OBDANIA® JOB-1 Server Monitoring Service -- Trouble has cleared on SERVER-A"}, mail.SubjectsTo("boss@localhost"))
     End Sub
 
     <Fact>
     Public Sub FileWithoutTheHeaderIsReportedThenEscalated()
-        File.WriteAllText(Path.Combine(folder.Root, "mon", "notes.txt"), "not a status file" & vbCrLf)
+        ' The folder's first file lacks the header; the scan goes on to the server's file after it.
+        Report("SERVER-A", Now.AddMinutes(-3))
+        Report("SERVER-B", Now.AddMinutes(-3))
+        Dim sFirst As String = Directory.GetFiles(Path.Combine(folder.Root, "mon"))(0)
+        File.WriteAllText(sFirst, "not a status file" & vbCrLf)
         Scan()
-        Assert.Equal({"OBDANIA® JOB-1 Server Monitoring Service File Error"}, mail.SubjectsTo("admin1@localhost"))
+        Assert.Equal({"OBDANIA® JOB-1 Server Monitoring Service File Error", If(sFirst.EndsWith("SERVER-A.txt"), "OBDANIA® JOB-1 Srvr Mon Svc Err On SERVER-B", ALERT)}, mail.SubjectsTo("admin1@localhost"))
         Dim escalation As Timers.Timer = FieldOf(service, "_MyBTimer")
         Assert.True(escalation.Enabled)
         Assert.Equal(30 * 60 * 1000.0, escalation.Interval)

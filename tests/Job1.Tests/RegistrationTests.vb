@@ -68,7 +68,27 @@ Public Class RegistrationTests
                 Assert.Null(FieldOf(splash, "sCustMI"))
             End Using
         Next
+        ' A folder that cannot be written gives Error 61, and the program goes on.
+        Using splash As New Splash()
+            Assert.EndsWith("Error 61", TitleOfMessageBoxShownBy(Sub() CallMember(splash, "WriteMainConfig", CShort(7), Path.Combine(sFolder, "missing", "Job1S.cfg"))))
+        End Using
     End Sub
+
+    ''' <summary>
+    ''' Runs an action that shows a message box, closes the box, and returns its title.
+    ''' </summary>
+    Private Shared Function TitleOfMessageBoxShownBy(ByVal action As Action) As String
+        Dim sTitle As String = Nothing
+        Using closer As New Timer() With {.Interval = 100}
+            AddHandler closer.Tick, Sub()
+                                        Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Modal)
+                                        If box IsNot Nothing Then sTitle = box.Text : box.Close()
+                                    End Sub
+            closer.Start()
+            action()
+        End Using
+        Return sTitle
+    End Function
 
     <Fact>
     Public Sub RegFormRefusesDifferingConfirmationsAndTellsCancelFromOK()
