@@ -281,14 +281,17 @@ Public Class Job1SrvrMonSvc
         ' "D:\Mon\". If there is no backslash, the previous folder (initially empty) stays in use.
         y = InStrRev(sOutputFromServicePath, "\")
         If y > 0 Then sFindFilesInThisPath = Mid(sOutputFromServicePath, 1, y)
-        GetFilesInPath()
-
+        ' The timer is turned back on even after a scan that throws.
         Try
-            MyATimer.Enabled = True  'triggers self next time
+            GetFilesInPath()
+        Finally
+            Try
+                MyATimer.Enabled = True  'triggers self next time
 
-        Catch ex As Exception
-            PostEventToSystemLog(0, "OBDANIA® Job1 Server Monitor Service stopped--Timer trouble", 775)
+            Catch ex As Exception
+                PostEventToSystemLog(0, "OBDANIA® Job1 Server Monitor Service stopped--Timer trouble", 775)
 
+            End Try
         End Try
 
 
