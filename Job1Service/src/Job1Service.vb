@@ -23,9 +23,9 @@ Public Class Job1Service
     ''' service name given to ServiceController. Row 2 is the name used in emails and the status
     ''' file. Row 4 is the state code from Lighting. Columns 0 to 44 are polled; column 45 never is.
     ''' </summary>
-    Private ShowServices(4, 45) As Object
+    Private ShowServices(4, MAXMONITORING) As Object
     Private nShowThisNumber As Short
-    Private nMaxToShow As Short = 45
+    Private nMaxToShow As Short = MAXMONITORING
     Private sMachineName As String
     Private bKillit As Boolean = False
     Private nServiceIndex As Integer = 0
@@ -38,7 +38,7 @@ Public Class Job1Service
     Private sBetaDeathMonth As String
     Private sBetaDeathYear As String
     Private nMonitoring As Short = 0
-    Private sK As String
+    Private sServiceName As String
     Private shold As String
     Private sRegKey As String
     Private sAppName As String
@@ -61,7 +61,7 @@ Public Class Job1Service
     ''' Per-slot mail switch, set by BECn config tags. Stop, restart and escalation mail is sent for
     ''' a slot only when this is True.
     ''' </summary>
-    Private bECs(45) As Boolean
+    Private bECs(MAXMONITORING) As Boolean
     Private nEscalateInterval As Short
     Private sEscalateEmailAddress As String = ""
     Private sEscalateEmailAddress2 As String = ""
@@ -71,7 +71,7 @@ Public Class Job1Service
     ''' entry to True, so a service that is already stopped at startup sends a stop email on the
     ''' first poll.
     ''' </summary>
-    Private bLastLightGreen(45) As Boolean
+    Private bLastLightGreen(MAXMONITORING) As Boolean
     ''' <summary>
     ''' True once the escalation for nReportedSvc has been sent; later escalation ticks return early
     ''' while it is set.
@@ -151,7 +151,7 @@ Public Class Job1Service
     ''' </summary>
     Private Sub ShowLights()
         bServicesStopped = False
-        For n As Short = 0 To 44
+        For n As Short = 0 To MAXMONITORING - 1
             Lighting(n)
         Next
         'write output file
@@ -168,18 +168,18 @@ Public Class Job1Service
         ShowServices(4, nIndex) = 2
         If ShowServices(0, nIndex) <> "" And ShowServices(0, nIndex) <> Nothing Then
             Try
-                ' sK is the trimmed row 1 only. When row 1 is blank it is filled from row 0 below,
-                ' but sK stays empty, so the names in the Select are matched only against a
-                ' non-blank row 1.
-                sK = Trim(ShowServices(1, nIndex))
-                If sK = "" Or sK = Nothing Then
+                ' sServiceName is the trimmed row 1 only. When row 1 is blank it is filled from row 0
+                ' below, but sServiceName stays empty, so the names in the Select are matched only
+                ' against a non-blank row 1.
+                sServiceName = Trim(ShowServices(1, nIndex))
+                If sServiceName = "" Or sServiceName = Nothing Then
                     ShowServices(1, nIndex) = ShowServices(0, nIndex)
                     ShowServices(2, nIndex) = ShowServices(0, nIndex)
                     ShowServices(4, nIndex) = 2
                 End If
                 ' These names are reported as running without querying them and never trigger
                 ' mail. The match ignores case.
-                Select Case LCase$(sK)
+                Select Case LCase$(sServiceName)
                     Case "eventlog"
                         ShowServices(4, nIndex) = 1
                         Exit Sub
@@ -196,11 +196,11 @@ Public Class Job1Service
                         ShowServices(4, nIndex) = 1
                         Exit Sub
                 End Select
-                sK = ShowServices(1, nIndex)
+                sServiceName = ShowServices(1, nIndex)
                 ' Built from a name only, so the controller addresses the local computer. An
                 ' unknown service name throws when Status is read and ends in the Catch with
                 ' state 2.
-                Dim sc As New ServiceController(sK)
+                Dim sc As New ServiceController(sServiceName)
                 ' Every state but Stopped counts as running, also for a service that does not
                 ' accept stop requests.
                 If sc.Status <> ServiceControllerStatus.Stopped Then
@@ -258,16 +258,16 @@ Public Class Job1Service
         AddHandler MyATimer.Elapsed, AddressOf myAtimer_Elapsed
         AddHandler MyBTimer.Elapsed, AddressOf myBtimer_Elapsed
         AddHandler MyCTimer.Elapsed, AddressOf myCtimer_Elapsed
-        For i As Short = 0 To 44
+        For i As Short = 0 To MAXMONITORING - 1
             bLastLightGreen(i) = True
         Next
         PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring started", 70)
         LoadConfigurationFromFile()
-        PostEventToSystemLog(0, "OBDANIA® Job-1 Service Configuration file loaded OK. (This is a normal message.)" & vbCrLf & sK & vbCrLf & Err.Description, 71)
+        PostEventToSystemLog(0, "OBDANIA® Job-1 Service Configuration file loaded OK. (This is a normal message.)" & vbCrLf & sServiceName & vbCrLf & Err.Description, 71)
         ' Slot 45's L0 value must equal "Wca". Otherwise, including when the config did not load,
         ' event 319 is logged and the process ends.
-        If sServiceCheck(0) <> "Wca" Or sServiceCheck(0) <> "Wca" Then
-            PostEventToSystemLog(2, "OBDANIA® Job-1 config file is corrupt...rerun your Job-1 Service Configuration file." & vbCrLf & sK & vbCrLf & Err.Description, 319)
+        If sServiceCheck(0) <> "Wca" Then
+            PostEventToSystemLog(2, "OBDANIA® Job-1 config file is corrupt...rerun your Job-1 Service Configuration file." & vbCrLf & sServiceName & vbCrLf & Err.Description, 319)
             Me.Dispose()
             End
         End If
@@ -279,10 +279,10 @@ Public Class Job1Service
         'set timer intervals
         ' Each poll turns MyATimer back on when it ends, so polls never overlap.
         MyATimer.AutoReset = False
-        MyATimer.Interval = CDbl(nTimerInterval * 1000)
-        MyBTimer.Interval = CDbl(nEscalateInterval * 60 * 1000)
+        MyATimer.Interval = nTimerInterval * 1000
+        MyBTimer.Interval = nEscalateInterval * 60 * 1000
         If nStartupDelay > 0 Then
-            MyCTimer.Interval = CDbl(nStartupDelay * 60 * 1000)
+            MyCTimer.Interval = nStartupDelay * 60 * 1000
         Else
             MyCTimer.Interval = 1
         End If
@@ -318,7 +318,7 @@ Public Class Job1Service
         ShowLights()
         'turn timer back on
         Try
-            MyATimer.Interval = CDbl(nTimerInterval * 1000)
+            MyATimer.Interval = nTimerInterval * 1000
             MyATimer.Enabled = True
         Catch ex As Exception
             ' The poll itself has already run when this is logged.
@@ -377,17 +377,17 @@ Public Class Job1Service
         FileClose(4)
     End Sub
     ''' <summary>
-    ''' Parses one config line of the form &lt;TAG&gt;value&lt;/TAG&gt;. The Static nOKNum1 keeps
+    ''' Parses one config line of the form &lt;TAG&gt;value&lt;/TAG&gt;. The Static sOpenTag keeps
     ''' the name of a tag whose closing tag has not been seen yet, so a value can span lines; it is
     ''' empty between tag pairs. Each line of such a value reaches the Select below, with the text
     ''' it carries.
     ''' </summary>
     Private Sub ParseConfigData(ByVal sL As String)
-        Static nOKNum1 As String
-        Dim nIndex, FirstLT, SecondLT, p As Short
+        Static sOpenTag As String
+        Dim nIndex, nFirstGT, nTagLen, nEndTagLen As Short
         Dim sTagOnly As String = ""
         Dim sLine As String
-        Dim sValue, sEndTag, sInner As String
+        Dim sIgnored, sEndTag As String
         Try
             sLine = sL
             Dim sTagClose As String = Nothing
@@ -395,67 +395,66 @@ Public Class Job1Service
             ' A blank line while a tag is open is passed to that tag as a single line break, so a
             ' CALL block keeps its empty lines. A blank line outside any tag is ignored.
             If sL = "" Or sL = Nothing Then
-                If nOKNum1 = "" Or nOKNum1 = Nothing Then
+                If sOpenTag = "" Or sOpenTag = Nothing Then
                     Exit Sub
                 End If
                 sL = "" & vbCrLf
-                p = Len(sL)
-                sTagOnly = UCase$(nOKNum1)
+                nEndTagLen = Len(sL)
+                sTagOnly = UCase$(sOpenTag)
                 sTagClose = ""
-                SecondLT = Len(sTagOnly)
+                nTagLen = Len(sTagOnly)
             Else
-                ' Closing line of a value that began on an earlier line. With nOKNum1 = "CALL" and
+                ' Closing line of a value that began on an earlier line. With sOpenTag = "CALL" and
                 ' "more text</CALL>" (16 chars), the last 7 chars "</CALL>" are cut off and "more
                 ' text" is dispatched. The name match is case-sensitive against the opening tag as
                 ' it was written.
-                If nOKNum1 <> "" And nOKNum1 <> Nothing Then
-                    sTagClose = Mid$(sL, Len(sL) - Len(nOKNum1) - 2)
+                If sOpenTag <> "" And sOpenTag <> Nothing Then
+                    sTagClose = Mid$(sL, Len(sL) - Len(sOpenTag) - 2)
                     If Mid$(sTagClose, 1, 2) = "</" Then
                         sTagClose = Mid$(sTagClose, 3, Len(sTagClose) - 3)
-                        If sTagClose = nOKNum1 Then
+                        If sTagClose = sOpenTag Then
                             'if here, then this is valid tag close
                             sL = Mid$(sL, 1, Len(sL) - Len(sTagClose) - 3)
-                            sTagOnly = UCase$(nOKNum1)
-                            nOKNum1 = ""
-                            SecondLT = Len(sTagOnly)
+                            sTagOnly = UCase$(sOpenTag)
+                            sOpenTag = ""
+                            nTagLen = Len(sTagOnly)
                             GoTo EndLTandGT
                         End If
                     End If
                 End If
                 ' if here, not an end-tag, so start parsing
-                FirstLT = InStr(sL, ">")
-                If FirstLT = 0 And (nOKNum1 = "" Or nOKNum1 = Nothing) Then
+                nFirstGT = InStr(sL, ">")
+                If nFirstGT = 0 And (sOpenTag = "" Or sOpenTag = Nothing) Then
                     PostEventToSystemLog(2, "OBDANIA® Job-1 Services Monitoring config file is corrupt at line:" & vbCrLf & sLine, 160)
                     Exit Sub
                 End If
                 ' A middle line of a value that spans lines has no tag and goes to the open tag.
-                If FirstLT = 0 Then sTagOnly = UCase$(nOKNum1) : GoTo EndLTandGT
-                sTagOnly = Mid$(sL, 2, FirstLT - 2) 'removes < and ">"
-                SecondLT = Len(sTagOnly)
+                If nFirstGT = 0 Then sTagOnly = UCase$(sOpenTag) : GoTo EndLTandGT
+                sTagOnly = Mid$(sL, 2, nFirstGT - 2) 'removes < and ">"
+                nTagLen = Len(sTagOnly)
                 If Mid$(sTagOnly, 1, 1) = "/" Then
                     'this is an end tag
-                    If UCase$(Mid$(sTagOnly, 2, SecondLT - 1)) = UCase$(nOKNum1) Then
-                        sTagOnly = nOKNum1  '</Tag>
-                        nOKNum1 = ""        'reset nOKNum1 to indicate we're outside of the tag pair
-                        sL = Mid$(sL, 1, Len(sL) - SecondLT - 2)
+                    If UCase$(Mid$(sTagOnly, 2, nTagLen - 1)) = UCase$(sOpenTag) Then
+                        sTagOnly = sOpenTag  '</Tag>
+                        sOpenTag = ""        'reset sOpenTag to indicate we're outside of the tag pair
+                        sL = Mid$(sL, 1, Len(sL) - nTagLen - 2)
                         GoTo EndLTandGT
                     End If
                 End If
                 ' Single-line example "<TI>30</TI>": the first ">" is at 4, so the tag is "TI" and
-                ' the rest is "30</TI>". With p = 5 the slice "/TI" is taken from that rest; it
-                ' matches, nOKNum1 is cleared and "30" is kept. Without a closing tag, nOKNum1
+                ' the rest is "30</TI>". With nEndTagLen = 5 the slice "/TI" is taken from that rest;
+                ' it matches, sOpenTag is cleared and "30" is kept. Without a closing tag, sOpenTag
                 ' stays set and the text after the opening tag is dispatched as a partial value.
-                nOKNum1 = sTagOnly
-                sL = Mid$(sL, FirstLT + 1, Len(sL) - FirstLT)
-                p = Len(sTagOnly) + 3
-                sEndTag = UCase$(Mid$(sL, Len(sL) - p + 2, Len(sTagOnly) + 1))
+                sOpenTag = sTagOnly
+                sL = Mid$(sL, nFirstGT + 1, Len(sL) - nFirstGT)
+                nEndTagLen = Len(sTagOnly) + 3
+                sEndTag = UCase$(Mid$(sL, Len(sL) - nEndTagLen + 2, Len(sTagOnly) + 1))
                 sTagOnly = UCase$(sTagOnly)
                 If sEndTag <> ("/" & sTagOnly) Then
                 Else
                     'if here, then this is an end tag and we pick up the text within the tags
-                    nOKNum1 = ""
-                    sL = Mid$(sL, 1, Len(sL) - p)
-                    sInner = sL
+                    sOpenTag = ""
+                    sL = Mid$(sL, 1, Len(sL) - nEndTagLen)
                 End If
             End If
 EndLTandGT:
@@ -466,9 +465,9 @@ EndLTandGT:
                 ' TOP, LEFT, NOP, BIF, BOF, IABC and IABB are accepted and their values dropped,
                 ' which keeps them out of the corrupt-line branch.
                 Case "TOP"
-                    sValue = sL
+                    sIgnored = sL
                 Case "LEFT"
-                    sValue = sL
+                    sIgnored = sL
                 Case "L0-0"
                     ShowServices(0, 0) = sL
                 Case "L1-0"
@@ -773,15 +772,15 @@ EndLTandGT:
                 Case "EIP"
                     sEmailServerIP = sL
                 Case "NOP"
-                    sValue = sL
+                    sIgnored = sL
                 Case "BIF"
-                    sValue = sL
+                    sIgnored = sL
                 Case "BOF"
-                    sValue = sL
+                    sIgnored = sL
                 Case "IABC"
-                    sValue = sL
+                    sIgnored = sL
                 Case "IABB"
-                    sValue = sL
+                    sIgnored = sL
                 ' Clears sCallSupportInfo, so IT has to come before the CALL lines or it wipes
                 ' what they collected.
                 Case "IT"
@@ -892,31 +891,20 @@ EndLTandGT:
     ''' becomes the event ID, which the event log limits to 0 to 65535.
     ''' </summary>
     Private Sub PostEventToSystemLog(ByVal eType As Short, ByVal sMessage As String, ByVal nErrNum As Integer)
-        Dim typeInfo As EventLogEntryType
-        Dim typeError As EventLogEntryType
-        Dim typeWarning As EventLogEntryType
-        typeInfo = EventLogEntryType.Information
-        typeError = EventLogEntryType.Error
-        typeWarning = EventLogEntryType.Warning
-
         Dim EventLog As New System.Diagnostics.EventLog("Application", My.Computer.Name, "OBDANIA-Job-1SM")
 
         Select Case eType
             Case 0
-                EventLog.WriteEntry(sMessage, typeInfo, nErrNum)
+                EventLog.WriteEntry(sMessage, EventLogEntryType.Information, nErrNum)
             Case 1
-                EventLog.WriteEntry(sMessage, typeWarning, nErrNum)
+                EventLog.WriteEntry(sMessage, EventLogEntryType.Warning, nErrNum)
             Case 2
-                EventLog.WriteEntry(sMessage, typeError, nErrNum)
+                EventLog.WriteEntry(sMessage, EventLogEntryType.Error, nErrNum)
             Case Else
-                EventLog.WriteEntry(sMessage, typeError, nErrNum)
+                EventLog.WriteEntry(sMessage, EventLogEntryType.Error, nErrNum)
         End Select
 
         EventLog.Close()
-        EventLog = Nothing
-        typeInfo = Nothing
-        typeError = Nothing
-        typeWarning = Nothing
 
         Return
     End Sub
@@ -930,7 +918,7 @@ EndLTandGT:
         Dim nAttempt As Short
         Dim bEmailSuccess As Boolean
         Dim sb As String = ""
-        Dim subjecty As String = "OBDANIA® JOB-1 Monitored Service Has Stopped"
+        Dim sSubject As String = "OBDANIA® JOB-1 Monitored Service Has Stopped"
 
         nAttempt = 0
         If bECs(nIndex) = False Then
@@ -946,7 +934,7 @@ EndLTandGT:
             sb = sb & "Date/time=" & Now.Date & " at " & Now.TimeOfDay.Hours & ":" & Now.TimeOfDay.Minutes & vbCrLf
             sb = sb & "Escalation will occur in " & nEscalateInterval.ToString & " minutes."
 
-            StoppedAt = CStr(Today.Date) & " at " & Now.TimeOfDay.Hours & ":" & Now.TimeOfDay.Minutes
+            StoppedAt = Today.Date & " at " & Now.TimeOfDay.Hours & ":" & Now.TimeOfDay.Minutes
 
             ' MyBTimer ticks after nEscalateInterval minutes unless CancelEmails disables it
             ' first.
@@ -958,7 +946,7 @@ NextAttemptMgr1:
             If sEmailAddresses1 <> "" And sEmailAddresses1 <> Nothing Then
                 nAttempt += 1
                 'send email
-                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses1, subjecty, sb, False, sEmailServerIP)
+                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses1, sSubject, sb, False, sEmailServerIP)
 
                 If bEmailSuccess = True Then
                     PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "email was sent to " & sEmailAddresses1 & "--" & ShowServices(2, nIndex) & " stopped", 907)
@@ -977,7 +965,7 @@ NextEmailTo:
             If sEmailAddresses2 <> "" And sEmailAddresses2 <> Nothing Then
                 nAttempt += 1
                 'send email
-                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses2, subjecty, sb, False, sEmailServerIP)
+                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses2, sSubject, sb, False, sEmailServerIP)
 
                 If bEmailSuccess = True Then
                     PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "email was sent to " & sEmailAddresses2 & "--" & ShowServices(2, nIndex) & " stopped", 882)
@@ -995,7 +983,7 @@ NextEmailTo:
 NextEmailTo3:
             If sEmailAddresses3 <> "" And sEmailAddresses3 <> Nothing Then
                 nAttempt += 1
-                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses3, subjecty, sb, False, sEmailServerIP)
+                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses3, sSubject, sb, False, sEmailServerIP)
 
                 If bEmailSuccess = True Then
                     PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "email was sent to " & sEmailAddresses3 & "--" & ShowServices(2, nIndex) & " stopped", 897)
@@ -1019,7 +1007,7 @@ NextEmailTo3:
         Dim nAttempt As Short
         Dim bEmailSuccess As Boolean
         Dim sb As String = ""
-        Dim subjecty As String = "OBDANIA® JOB-1 Monitored Service Has Restarted"
+        Dim sSubject As String = "OBDANIA® JOB-1 Monitored Service Has Restarted"
 
         If Not nReportedSvc = nindex Then Exit Sub
 
@@ -1029,15 +1017,15 @@ NextEmailTo3:
         If bECs(nindex) = False Then Exit Sub
         sb = "On computer " & sMachineName & "," & vbCrLf
         sb = sb & "Monitored service " & ShowServices(1, nindex) & "=" & ShowServices(2, nindex) & " restarted." & vbCrLf
-        sb = sb & "Date/time=" & CStr(Today.Date) & " at " & TimeString & vbCrLf
-        StoppedAt = CStr(Today.Date) & " at " & Now.TimeOfDay.Hours & ":" & Now.TimeOfDay.Minutes
+        sb = sb & "Date/time=" & Today.Date & " at " & TimeString & vbCrLf
+        StoppedAt = Today.Date & " at " & Now.TimeOfDay.Hours & ":" & Now.TimeOfDay.Minutes
         nReportedSvc = -1
         nAttempt = 0
 NextAttemptMgr2:
         If sEmailAddresses1 <> "" And sEmailAddresses1 <> Nothing Then
             nAttempt += 1
             'send email
-            bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses1, subjecty, sb, False, sEmailServerIP)
+            bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses1, sSubject, sb, False, sEmailServerIP)
 
             If bEmailSuccess = True Then
                 PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "email was sent to " & sEmailAddresses1 & "--" & ShowServices(2, nindex) & " restarted", 972)
@@ -1054,7 +1042,7 @@ NextAttemptMgr2:
 NextEmailTo2:
         If sEmailAddresses2 <> "" And sEmailAddresses2 <> Nothing Then
             nAttempt += 1
-            bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses2, subjecty, sb, False, sEmailServerIP)
+            bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses2, sSubject, sb, False, sEmailServerIP)
 
             If bEmailSuccess = True Then
                 PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "email was sent to " & sEmailAddresses2 & "--" & ShowServices(2, nindex) & " restarted", 882)
@@ -1069,7 +1057,7 @@ NextEmailTo2:
 NextEmailTo3:
         If sEmailAddresses3 <> "" And sEmailAddresses3 <> Nothing Then
             nAttempt += 1
-            bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses3, subjecty, sb, False, sEmailServerIP)
+            bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEmailAddresses3, sSubject, sb, False, sEmailServerIP)
 
             If bEmailSuccess = True Then
                 PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "email was sent to " & sEmailAddresses3 & "--" & ShowServices(2, nindex) & " restarted", 897)
@@ -1084,7 +1072,7 @@ NextEscEmailTo:
         If sEscalateEmailAddress <> "" And sEscalateEmailAddress <> Nothing Then
             nAttempt += 1
             If bEscalated Then
-                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress, subjecty, sb, False, sEmailServerIP)
+                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress, sSubject, sb, False, sEmailServerIP)
 
                 If bEmailSuccess = True Then
                     PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "Cancel escalation email was sent to " & sEscalateEmailAddress & "--" & ShowServices(2, nindex) & " restarted", 1017)
@@ -1104,7 +1092,7 @@ NextEscEmailTo2:
         If sEscalateEmailAddress2 <> "" And sEscalateEmailAddress2 <> Nothing Then
             If bEscalated Then
                 nAttempt += 1
-                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress2, subjecty, sb, False, sEmailServerIP)
+                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress2, sSubject, sb, False, sEmailServerIP)
 
                 If bEmailSuccess = True Then
                     PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "Cancel escalation email was sent to " & sEscalateEmailAddress2 & "--" & ShowServices(2, nindex) & " restarted", 882)
@@ -1122,7 +1110,7 @@ NextEscEmailTo3:
         If sEscalateEmailAddress3 <> "" And sEscalateEmailAddress3 <> Nothing Then
             If bEscalated Then
                 nAttempt += 1
-                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress3, subjecty, sb, False, sEmailServerIP)
+                bEmailSuccess = SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress3, sSubject, sb, False, sEmailServerIP)
 
                 If bEmailSuccess = True Then
                     PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "Cancel escalation email was sent to " & sEscalateEmailAddress3 & "--" & ShowServices(2, nindex) & " restarted", 897)
@@ -1144,7 +1132,7 @@ NextEscEmailTo3:
     Private Sub myBtimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
         Dim nAttempt As Short
         Dim sb As String = ""
-        Dim subjecty As String = "OBDANIA® JOB-1 ESCALATION!  A monitored service has stopped on " & sMachineName
+        Dim sSubject As String = "OBDANIA® JOB-1 ESCALATION!  A monitored service has stopped on " & sMachineName
         nAttempt = 0
         If nReportedSvc < 0 Then
             Exit Sub
@@ -1156,7 +1144,7 @@ NextEscEmailTo3:
         sb = "On computer " & sMachineName & "," & vbCrLf
         sb = sb & "Monitored service " & ShowServices(1, nReportedSvc) & "=" & ShowServices(2, nReportedSvc) & " stopped." & vbCrLf
         sb = sb & "Stopped at " & StoppedAt & vbCrLf
-        sb = sb & "Now=" & CStr(Today.Date) & " at " & TimeString & vbCrLf
+        sb = sb & "Now=" & Today.Date & " at " & TimeString & vbCrLf
         sb = sb & "Emails about this problem were sent to:" & vbCrLf & sEmailAddresses1 & vbCrLf & sEmailAddresses2 & vbCrLf & sEmailAddresses3 & vbCrLf
         sb = sb & vbCrLf & "This escalation is the last email Job-1 will send."
         ' Set before sending, so a later tick exits at the check above even while this one is
@@ -1166,7 +1154,7 @@ NextEscEmailTo3:
 NextEscEmailTo1:
         If sEscalateEmailAddress <> "" And sEscalateEmailAddress <> Nothing Then
             nAttempt += 1
-            If SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress, subjecty, sb, False, sEmailServerIP) Then
+            If SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress, sSubject, sb, False, sEmailServerIP) Then
                 PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "Escalation email was sent to " & sEscalateEmailAddress & "--" & ShowServices(2, nReportedSvc) & " stopped", 1079)
             Else
                 If nAttempt <= 3 Then GoTo NextEscEmailTo1
@@ -1178,7 +1166,7 @@ NextEscEmailTo1:
 NextEscEmailTo2:
         If sEscalateEmailAddress2 <> "" And sEscalateEmailAddress2 <> Nothing Then
             nAttempt += 1
-            If SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress2, subjecty, sb, False, sEmailServerIP) Then
+            If SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress2, sSubject, sb, False, sEmailServerIP) Then
                 PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "escalation email was sent to " & sEscalateEmailAddress2 & "--" & ShowServices(2, nReportedSvc) & " stopped", 882)
             Else
                 If nAttempt <= 3 Then GoTo NextEscEmailTo2
@@ -1190,7 +1178,7 @@ NextEscEmailTo2:
 NextEscEmailTo3:
         If sEscalateEmailAddress3 <> "" And sEscalateEmailAddress3 <> Nothing Then
             nAttempt += 1
-            If SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress3, subjecty, sb, False, sEmailServerIP) Then
+            If SMTPSendMail(sFromEmailAddress, sEscalateEmailAddress3, sSubject, sb, False, sEmailServerIP) Then
                 PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "escalation email was sent to " & sEscalateEmailAddress3 & "--" & ShowServices(2, nReportedSvc) & " stopped", 897)
             Else
                 If nAttempt <= 3 Then GoTo NextEscEmailTo3
@@ -1200,7 +1188,7 @@ NextEscEmailTo3:
 NextEmailTo:
         If sEmailAddresses1 <> "" And sEmailAddresses1 <> Nothing Then
             nAttempt += 1
-            If SMTPSendMail(sFromEmailAddress, sEmailAddresses1, subjecty, sb, False, sEmailServerIP) Then
+            If SMTPSendMail(sFromEmailAddress, sEmailAddresses1, sSubject, sb, False, sEmailServerIP) Then
                 PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "email was sent to " & sEmailAddresses1 & "--" & ShowServices(2, nReportedSvc) & " stopped", 1124)
                 ' The timer is stopped only after a successful send to the first admin address.
                 ' Until then it keeps ticking, but each tick returns at the bEscalated check.
@@ -1216,7 +1204,7 @@ NextEmailTo:
 NextEmailTo2:
         If sEmailAddresses2 <> "" And sEmailAddresses2 <> Nothing Then
             nAttempt += 1
-            If SMTPSendMail(sFromEmailAddress, sEmailAddresses2, subjecty, sb, False, sEmailServerIP) Then
+            If SMTPSendMail(sFromEmailAddress, sEmailAddresses2, sSubject, sb, False, sEmailServerIP) Then
                 PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "email was sent to " & sEmailAddresses2 & "--" & ShowServices(2, nReportedSvc) & " stopped", 882)
                 nAttempt = 0
             Else
@@ -1229,7 +1217,7 @@ NextEmailTo2:
 NextEmailTo3:
         If sEmailAddresses3 <> "" And sEmailAddresses3 <> Nothing Then
             nAttempt += 1
-            If SMTPSendMail(sFromEmailAddress, sEmailAddresses3, subjecty, sb, False, sEmailServerIP) Then
+            If SMTPSendMail(sFromEmailAddress, sEmailAddresses3, sSubject, sb, False, sEmailServerIP) Then
                 PostEventToSystemLog(0, "OBDANIA® Job-1 Services Monitoring--" & "email was sent to " & sEmailAddresses3 & "--" & ShowServices(2, nReportedSvc) & " stopped", 897)
             Else
                 If nAttempt <= 3 Then GoTo NextEmailTo3
@@ -1274,11 +1262,11 @@ tryagain:
         Try
             Print(6, "<ID>OBDANIA®--Job-1</ID>" & vbCrLf)
             Print(6, "<MN>" & sMachineName & "</MN>" & vbCrLf)
-            Print(6, "<DA>" & Today.Date.Month.ToString & "/" & Today.Date.Day.ToString & "/" & CStr(Today.Date.Year.ToString) & "</DA>" & vbCrLf)
-            Print(6, "<TOD>" & CStr(DateAndTime.TimeOfDay.Hour.ToString) & ":" & CStr(DateAndTime.TimeOfDay.Minute.ToString) & ":" & CStr(DateAndTime.TimeOfDay.Second) & "</TOD>" & vbCrLf)
+            Print(6, "<DA>" & Today.Date.Month.ToString & "/" & Today.Date.Day.ToString & "/" & Today.Date.Year.ToString & "</DA>" & vbCrLf)
+            Print(6, "<TOD>" & DateAndTime.TimeOfDay.Hour.ToString & ":" & DateAndTime.TimeOfDay.Minute.ToString & ":" & DateAndTime.TimeOfDay.Second.ToString & "</TOD>" & vbCrLf)
             ' Seconds, as read from the TI tag.
             Print(6, "<TI>" & nTimerInterval.ToString & "</TI>" & vbCrLf)
-            For nRecCount = 0 To 44
+            For nRecCount = 0 To MAXMONITORING - 1
                 Print(6, "<" & nRecCount.ToString & ">" & ShowServices(2, nRecCount) & " = " & ShowServices(4, nRecCount) & "</" & nRecCount.ToString & ">" & vbCrLf)
             Next
             Print(6, "<IDEnd>OBDANIA®--Job-1</IDEnd>" & vbCrLf)
