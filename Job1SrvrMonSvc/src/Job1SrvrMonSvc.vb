@@ -37,9 +37,9 @@ Public Class Job1SrvrMonSvc
     ''' Rows 0 to 2 and columns 0 to 44 are filled from the L tags. Column 45 goes to sServiceCheck
     ''' instead.
     ''' </summary>
-    Dim ShowServices(4, 45)
+    Dim ShowServices(4, MAXMONITORING)
     Dim nShowThisNumber As Short
-    Dim nMaxToShow As Short = 45
+    Dim nMaxToShow As Short = MAXMONITORING
     Dim sMachineName As String
     Dim bKillit As Boolean = False
     Dim nServiceIndex As Integer = 0
@@ -66,12 +66,12 @@ Public Class Job1SrvrMonSvc
     ''' <summary>
     ''' Indexes 0 to 45, set from BEC tags.
     ''' </summary>
-    Dim bECs(45) As Boolean
+    Dim bECs(MAXMONITORING) As Boolean
     Dim nEscalateInterval As Short
     Dim sEscalateEmailAddress As String = ""
     Dim sEscalateEmailAddress2 As String = ""
     Dim sEscalateEmailAddress3 As String = ""
-    Dim bLastLightGreen(45) As Boolean
+    Dim bLastLightGreen(MAXMONITORING) As Boolean
     Dim bEscalated As Boolean = False
     Dim sFromEmailAddress As String = ""
     Dim nStartupDelay As Short = 5
@@ -177,8 +177,6 @@ Public Class Job1SrvrMonSvc
     ''' is enabled because the C and D intervals come from it.
     ''' </summary>
     Public Sub SetupService()
-        Dim x As Short
-
         MyATimer = New Timers.Timer()
         MyBTimer = New Timers.Timer()
         MyCTimer = New Timers.Timer
@@ -199,7 +197,7 @@ Public Class Job1SrvrMonSvc
         ' The config must carry tag L0-45 with the value "Wca". If the file failed its header
         ' check or did not load, sServiceCheck(0) is still empty, and the service logs the problem
         ' and ends the process here.
-        If sServiceCheck(0) <> "Wca" Or sServiceCheck(0) <> "Wca" Then 'also did it load at all?
+        If sServiceCheck(0) <> "Wca" Then 'also did it load at all?
             PostEventToSystemLog(2, "OBDANIA® Job-1 Server Monitor Service--config file is corrupt...rerun your Job-1 Service Configuration." & vbCrLf & sK & vbCrLf & Err.Description, 319)
             Me.Dispose()
             End
@@ -243,44 +241,35 @@ Public Class Job1SrvrMonSvc
     ''' nErrNum becomes the event ID. A new EventLog is opened and closed on every call.
     ''' </summary>
     Private Sub PostEventToSystemLog(ByVal eType As Short, ByVal sMessage As String, ByVal nErrNum As Integer)
-        Dim InfoLogEntry As EventLogEntryType = EventLogEntryType.Information
-        Dim ErrorLogEntry As EventLogEntryType = EventLogEntryType.Error
-        Dim WarningLogEntry As EventLogEntryType = EventLogEntryType.Warning
-        Dim s As New System.Diagnostics.EventLog("Application", My.Computer.Name, "OBDANIA® Job1 Server Monitor Service")
+        Dim EventLog As New System.Diagnostics.EventLog("Application", My.Computer.Name, "OBDANIA® Job1 Server Monitor Service")
 
         Select Case eType
 
             Case 0
-                s.WriteEntry(sMessage, InfoLogEntry, nErrNum)
+                EventLog.WriteEntry(sMessage, EventLogEntryType.Information, nErrNum)
             Case 1
-                s.WriteEntry(sMessage, WarningLogEntry, nErrNum)
+                EventLog.WriteEntry(sMessage, EventLogEntryType.Warning, nErrNum)
             Case 2
-                s.WriteEntry(sMessage, ErrorLogEntry, nErrNum)
+                EventLog.WriteEntry(sMessage, EventLogEntryType.Error, nErrNum)
 
 
             Case Else
-                s.WriteEntry(sMessage, ErrorLogEntry, nErrNum)
+                EventLog.WriteEntry(sMessage, EventLogEntryType.Error, nErrNum)
 
         End Select
 
-        s.Close()
-        s = Nothing
-
-        InfoLogEntry = 0
-        ErrorLogEntry = 0
-        WarningLogEntry = 0
+        EventLog.Close()
 
     End Sub
 
 
     Private Sub myAtimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs)
-        Dim s As Short = 0
-        Dim y As String
+        Dim nLastBackslash As Integer
         ' The scan folder is the folder part of the OPF path. It keeps its trailing backslash
         ' because file names are appended directly at FileOpen. Example: "D:\Mon\out.txt" gives
         ' "D:\Mon\". If there is no backslash, the previous folder (initially empty) stays in use.
-        y = InStrRev(sOutputFromServicePath, "\")
-        If y > 0 Then sFindFilesInThisPath = Mid(sOutputFromServicePath, 1, y)
+        nLastBackslash = InStrRev(sOutputFromServicePath, "\")
+        If nLastBackslash > 0 Then sFindFilesInThisPath = Mid(sOutputFromServicePath, 1, nLastBackslash)
         ' The timer is turned back on even after a scan that throws.
         Try
             GetFilesInPath()
@@ -308,9 +297,7 @@ Public Class Job1SrvrMonSvc
         Dim lWorking As Int64
         Dim lWorking2 As Int64
         Dim lF As Int64
-        Dim sWorking As String = ""
         Dim i As Short
-        Dim sAlreadyReported As Boolean = False
         Dim sLine As String
         Dim x As String
         Dim j As Integer
@@ -359,14 +346,10 @@ over:
             ' leaving later files unread.
             Try
                 nCounter += 1
-                Dim flist(0) As Integer
-                flist(0) = 4
-                FileClose(flist)
+                FileClose(4)
                 FileOpen(4, sFindFilesInThisPath & sInputFileNameExt, OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
             Catch ex As Exception
-                Dim flist(0) As Integer
-                flist(0) = 4
-                FileClose(flist)
+                FileClose(4)
                 If nCounter > 5000 Then
                     sErrorIs = "The Job1 Server Monitoring Service failed to open the monitoring file from the servers. ERROR:" & Err.Description
                     HandleEmailsFileFail(sInputFileNameExt, sErrorIs)
@@ -393,23 +376,19 @@ over:
             While Not EOF(4)
                 sLine = LineInput(4)
                 If sLine = "<IDEnd>OBDANIA®--Job-1</IDEnd>" Then
-                    Dim flist(0) As Integer
-                    flist(0) = 4
-                    FileClose(flist)
+                    FileClose(4)
                     ' The file is already closed here, so the jump skips the second FileClose
                     ' below.
-                    GoTo aftercrap
+                    GoTo FileClosed
                 End If
 
                 x = ParseJob1Data(sLine)
 
 
             End While
-            Dim flist2(0) As Integer
-            flist2(0) = 4
-            FileClose(flist2)
+            FileClose(4)
 
-aftercrap:
+FileClosed:
 
             ' The time of day is split on colons as hour:minute:second. Example: "14:07:35" gives
             ' 14, 7 and 35. Val turns a non-numeric piece into 0.
@@ -459,25 +438,25 @@ aftercrap:
                 nFutureHr += 1
             End While
 
-            Dim nFutureYesterday As Short = nDayThen
-            Dim nFutureYMon As Short = nMonthThen
-            Dim nFutureY As Short = nYearThen
+            Dim nFutureDay As Short = nDayThen
+            Dim nFutureMonth As Short = nMonthThen
+            Dim nFutureYear As Short = nYearThen
             While nFutureHr > 24
                 nFutureHr -= 24
-                nFutureYesterday += 1
+                nFutureDay += 1
             End While
 
-            While nFutureYesterday > days_in_month(nFutureYMon - 1)
-                nFutureYesterday -= days_in_month(nFutureYMon - 1)
-                nFutureY += nFutureYMon \ 12
-                nFutureYMon = nFutureYMon Mod 12 + 1
+            While nFutureDay > days_in_month(nFutureMonth - 1)
+                nFutureDay -= days_in_month(nFutureMonth - 1)
+                nFutureYear += nFutureMonth \ 12
+                nFutureMonth = nFutureMonth Mod 12 + 1
             End While
 
             ' The deadline's date and time are compared with now, truncated to the minute. With
             ' the 14:09:05 deadline, a scan at 14:09 that day still counts as fresh and the one
             ' at 14:10 flags the machine.
             Dim t1 As DateTime = DateSerial(nNowY, nNowMO, nNowD) + New TimeSpan(nNowHR, nNowMIN, 0)
-            Dim t2 As DateTime = DateSerial(nFutureY, nFutureYMon, nFutureYesterday) + New TimeSpan(nFutureHr, nFutureMin, i)
+            Dim t2 As DateTime = DateSerial(nFutureYear, nFutureMonth, nFutureDay) + New TimeSpan(nFutureHr, nFutureMin, i)
 
             ' The report is stale. HandleEmails sends only the first alert per machine; later
             ' stale scans find the name in sReported and return.
@@ -626,13 +605,13 @@ aftercrap:
             If sReported(i, 1) = "0" Then
                 sThereMachineName = sReported(i, 0)
                 sReported(i, 1) = "1" 'is escalated
-                GoTo startdistpl
+                GoTo SendEscalation
             End If
         Next
         Exit Sub
 
 
-startdistpl:
+SendEscalation:
 
         sSubject = "OBDANIA® JOB-1 Srvr Mon Svc ESCALATION! Monitoring services has reported a problem on " & sThereMachineName
 
@@ -795,8 +774,8 @@ done:
 
     ''' <summary>
     ''' Sends the trouble-cleared notice. It blanks this machine's name in sReported and removes
-    ''' its row. If that row was escalated ("1"), it sets sNotify. The escalation contacts get a
-    ''' second notice only when sNotify is set.
+    ''' its row. If that row was escalated ("1"), it sets bNotify. The escalation contacts get a
+    ''' second notice only when bNotify is set.
     ''' </summary>
     Private Sub HandleCCEmails()
 
@@ -810,15 +789,15 @@ done:
         i = 0
 
         If i < 0 Then Exit Sub
-        Dim sNotify As Boolean
-        sNotify = False
+        Dim bNotify As Boolean
+        bNotify = False
 
         For i = 0 To nReported
             If sReported(i, 0) = sThereMachineName Then
                 sReported(i, 0) = ""
 
                 If sReported(i, 1) = "1" Then ' if this one is escalated
-                    sNotify = True
+                    bNotify = True
                     sReported(i, 1) = "" ' return to false
                 End If
             End If
@@ -833,7 +812,7 @@ done:
         sSendAlert &= "Job1 File: " & sInputFileNameExt & vbCrLf & "Reported trouble has cleared on " & sThereMachineName & vbCrLf
         sSendAlert &= "Date/time=" & Now.Date & " at " & Now.TimeOfDay.Hours & ":" & Now.TimeOfDay.Minutes & vbCrLf & "(Message# 644)" & vbCrLf
 
-        If sNotify Then
+        If bNotify Then
             sSendAlert &= "Escalation has occurred and those people will be notified of this trouble clearance." & vbCrLf
         End If
 
@@ -887,7 +866,7 @@ done:
         End While
 
         ' Without an escalated row, only the primary contacts are told.
-        If sNotify = False Then
+        If bNotify = False Then
 
             Exit Sub
         End If
@@ -1286,58 +1265,50 @@ over:
     ''' wrong header only logs and returns, and SetupService then catches it through sServiceCheck.
     ''' </summary>
     Private Sub LoadConfigurationFromFile()
-        Dim sK As String = ""
+        Dim sLine As String = ""
 
-        Dim flist1(0) As Integer
-        flist1(0) = 4
-        FileClose(flist1)
+        FileClose(4)
 
         Try
 
             FileOpen(4, CONFIGFILEPATH, OpenMode.Input, OpenAccess.Read)
 
             'Input Statement and File Header checks
-            sK = LineInput(4)
-            If sK <> "<ID>OBDANIA®--Job-1</ID>" Then
+            sLine = LineInput(4)
+            If sLine <> "<ID>OBDANIA®--Job-1</ID>" Then
                 PostEventToSystemLog(2, "OBDANIA® Job-1 configuration is invalid", 90)
                 Exit Sub
             End If
 
             While Not EOF(4)
-                sK = LineInput(4)
+                sLine = LineInput(4)
                 ' The end marker is recognised only as the file's final line. The same marker
                 ' earlier in the file goes to ParseConfigData as data.
                 If EOF(4) Then
-                    If sK <> "<IDEnd>OBDANIA®--Job-1</IDEnd>" Then
-                        PostEventToSystemLog(2, "OBDANIA® Job-1 configuration file is corrupt at line " & sK, 100)
+                    If sLine <> "<IDEnd>OBDANIA®--Job-1</IDEnd>" Then
+                        PostEventToSystemLog(2, "OBDANIA® Job-1 configuration file is corrupt at line " & sLine, 100)
 
-                        Dim list(0) As Integer
-                        list(0) = 4
-                        FileClose(list)
+                        FileClose(4)
                         End
                     Else
                         GoTo theend
                     End If
                 End If
                 'Process Data
-                ParseConfigData(sK)
+                ParseConfigData(sLine)
 
             End While
 
 theend:
         Catch ex As Exception
-            Dim list(0) As Integer
-            list(0) = 4
-            FileClose(list)
+            FileClose(4)
 
-            PostEventToSystemLog(2, "OBDANIA® Job-1 unable to read config file " & CONFIGFILEPATH & vbCrLf & sK & vbCrLf & Err.Description, 110)
+            PostEventToSystemLog(2, "OBDANIA® Job-1 unable to read config file " & CONFIGFILEPATH & vbCrLf & sLine & vbCrLf & Err.Description, 110)
             End
 
         End Try
 
-        Dim list1(0) As Integer
-        list1(0) = 4
-        FileClose(list1)
+        FileClose(4)
 
 
     End Sub
@@ -1357,7 +1328,6 @@ theend:
         Dim sClosingTag As String
         Dim sHold As String
         Dim nEnd As Short
-        Dim sValue As String
         Dim sIgnored As String
 
         Try
@@ -1421,7 +1391,6 @@ theend:
                 Else 'close tag is present and will chop off
                     sLastTag = "" 'erases 'check for closing tag' flag
                     sL = Mid(sL, 1, Len(sL) - nTagLen) 'chops last tag,, leaves residual value
-                    sValue = sL 'gets value
                 End If
 
 over:
