@@ -316,17 +316,14 @@ NoSave:
         ' sOpenTag is Static, so it survives between calls; a tag opened on one line stays open
         ' until a later line closes it, and it is cleared once the tag closes.
         Static sOpenTag As String
-        Dim nPtr1 As Short
-        Dim nPtr2 As Short
-        Dim nPtr3 As Short
-        Dim sT As String
-        Dim sTUC As String
+        Dim nFirstGT As Short
+        Dim nEndTagLen As Short
+        Dim nTagLen As Short
+        Dim sClosingTag As String
         Dim sTemp As String
         Dim sHere As String = sL
-        Dim sEncrypted As String = Nothing
-        Dim sUC As String
+        Dim sTag As String
         Dim sKey As String
-        Dim sHoldTag As String
         IHSSEC = New SN_Check2008.IHSsecurityClass()
         Try
 
@@ -334,52 +331,52 @@ NoSave:
             If sL = "" Or sL = Nothing Then
                 If sOpenTag = "" Or sOpenTag = Nothing Then Exit Sub
                 ' We have a closing tag but it is not in the file read
-                sL = vbCrLf : nPtr2 = Len(sL) : sUC = UCase(sOpenTag) : sEncrypted = "" : nPtr3 = Len(sUC)
+                sL = vbCrLf : nEndTagLen = Len(sL) : sTag = UCase(sOpenTag) : nTagLen = Len(sTag)
             Else
                 If sOpenTag <> "" And sOpenTag <> Nothing Then
                     ' A continuation line may end with the open tag's terminator. For sOpenTag
                     ' "RF" and sL "xyz</RF>", Mid(sL, 8-2-2) gives "</RF>", the name "RF" matches,
                     ' and sL is cut to "xyz".
-                    sT = Mid(sL, Len(sL) - Len(sOpenTag) - 2)
-                    If Mid(sT, 1, 2) = "</" Then
-                        sT = Mid(sT, 3, Len(sT) - 3)
-                        If sT = sOpenTag Then
+                    sClosingTag = Mid(sL, Len(sL) - Len(sOpenTag) - 2)
+                    If Mid(sClosingTag, 1, 2) = "</" Then
+                        sClosingTag = Mid(sClosingTag, 3, Len(sClosingTag) - 3)
+                        If sClosingTag = sOpenTag Then
                             ' We have a double terminator
-                            sL = Mid(sL, 1, Len(sL) - Len(sT) - 3)
-                            sUC = UCase(sOpenTag) : sOpenTag = "" : nPtr3 = Len(sUC)
+                            sL = Mid(sL, 1, Len(sL) - Len(sClosingTag) - 3)
+                            sTag = UCase(sOpenTag) : sOpenTag = "" : nTagLen = Len(sTag)
                             GoTo ParseData
                         End If
                     End If
                 End If
-                nPtr1 = InStr(sL, ">") : If nPtr1 = 0 And (sOpenTag = "" Or sOpenTag = Nothing) Then MsgBox("CAUTION: your config file is corrupt at line:" & vbCrLf & sHere, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "OBDANIA®--Job-1 (1319)") : Exit Sub
-                ' Tag name between "<" and the first ">". For "<RF>abc</RF>", nPtr1 is 4 and sUC
-                ' is "RF". A line with no ">" inside an open tag gives Mid a negative length, which
-                ' throws, and the Catch below reports the line.
-                sUC = Mid(sL, 2, nPtr1 - 2) : nPtr3 = Len(sUC)
-                If Mid(sUC, 1, 1) = "/" Then
-                    If UCase(Mid(sUC, 2, nPtr3 - 1)) = UCase(sOpenTag) Then
-                        sUC = sOpenTag : sOpenTag = ""
-                        sL = Mid(sL, 1, Len(sL) - nPtr3 - 2)
+                nFirstGT = InStr(sL, ">") : If nFirstGT = 0 And (sOpenTag = "" Or sOpenTag = Nothing) Then MsgBox("CAUTION: your config file is corrupt at line:" & vbCrLf & sHere, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "OBDANIA®--Job-1 (1319)") : Exit Sub
+                ' Tag name between "<" and the first ">". For "<RF>abc</RF>", nFirstGT is 4 and
+                ' sTag is "RF". A line with no ">" inside an open tag gives Mid a negative length,
+                ' which throws, and the Catch below reports the line.
+                sTag = Mid(sL, 2, nFirstGT - 2) : nTagLen = Len(sTag)
+                If Mid(sTag, 1, 1) = "/" Then
+                    If UCase(Mid(sTag, 2, nTagLen - 1)) = UCase(sOpenTag) Then
+                        sTag = sOpenTag : sOpenTag = ""
+                        sL = Mid(sL, 1, Len(sL) - nTagLen - 2)
                         GoTo ParseData
                     End If
                 End If
                 ' Remember the tag so that a closing tag on a following line is matched to it.
-                sOpenTag = sUC
-                sL = Mid(sL, nPtr1 + 1, Len(sL) - nPtr1)
-                nPtr2 = Len(sUC) + 3
+                sOpenTag = sTag
+                sL = Mid(sL, nFirstGT + 1, Len(sL) - nFirstGT)
+                nEndTagLen = Len(sTag) + 3
                 ' Takes the "/TAG" part of a trailing "</TAG>". With sL "abc</RF>" (length 8) and
-                ' nPtr2 5, Mid(sL, 5, 3) is "/RF", so sL becomes "abc" and the tag closes on this
-                ' same line.
-                sT = UCase(Mid(sL, Len(sL) - nPtr2 + 2, Len(sUC) + 1))
-                sUC = UCase(sUC)
-                If sT = "/" & sUC Then
-                    sOpenTag = "" : sL = Mid(sL, 1, Len(sL) - nPtr2) : sHoldTag = sL
+                ' nEndTagLen 5, Mid(sL, 5, 3) is "/RF", so sL becomes "abc" and the tag closes on
+                ' this same line.
+                sClosingTag = UCase(Mid(sL, Len(sL) - nEndTagLen + 2, Len(sTag) + 1))
+                sTag = UCase(sTag)
+                If sClosingTag = "/" & sTag Then
+                    sOpenTag = "" : sL = Mid(sL, 1, Len(sL) - nEndTagLen)
                 End If
             End If
 ParseData:
             ' An empty value leaves the field at whatever it already holds.
             If sL = "" Then Exit Sub
-            sKey = sUC
+            sKey = sTag
             ' These tags must match the ones WriteMainConfig writes. A Decrypt result of "ERR" is
             ' skipped, so the field keeps its previous value.
             Select Case sKey
