@@ -58,7 +58,7 @@ Public Class Splash
         ' (1040-596)/2 = 222.
         Me.Top = (Screen.PrimaryScreen.WorkingArea.Height - Me.Height) / 2
         Me.Left = (Screen.PrimaryScreen.WorkingArea.Width - Me.Width) / 2
-        Label2.Text = "OBDANIA® Job-1 Service Ver. 1.1.1"
+        Label2.Text = sPRODUCTNAME & " Ver. " & THISPRODUCTVER
         Try
         Catch
             MsgBox("Your installation is not correct.  Reload/repair the software installation on your machine before going on.", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, Me.Text & "--Installation error!")

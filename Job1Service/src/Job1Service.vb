@@ -220,7 +220,6 @@ Public Class Job1Service
                     bLastLightGreen(nIndex) = False
                 End If
                 sc.Close()
-                sc = Nothing
             Catch ex As Exception
                 ' bLastLightGreen keeps its old value, so a failed check neither sends nor cancels
                 ' mail.
@@ -824,7 +823,6 @@ EndLTandGT:
     ''' always returns True. Any other value returns False without sending.
     ''' </summary>
     Public Function SendTxtEmailNow(ByVal nSendType As Short, ByVal sSendToEmailAddress As String, ByVal sFromEmailAddress As String, ByVal sSendToFirstName As String, ByVal sSubjectLine As String, ByVal sMessageBody As String, ByVal sUseThisIP As String) As Boolean
-        Dim bSaveTxt As Boolean = True
         'value only to fool compiler into thinking bSendHTML is initiated
         Dim bSendHTML As Boolean = False
         If nSendType = 0 Then

@@ -382,7 +382,7 @@ over:
                     GoTo FileClosed
                 End If
 
-                x = ParseJob1Data(sLine)
+                ParseJob1Data(sLine)
 
 
             End While
