@@ -168,9 +168,9 @@ Public Class Job1Service
         ShowServices(4, nIndex) = 2
         If ShowServices(0, nIndex) <> "" And ShowServices(0, nIndex) <> Nothing Then
             Try
-                ' sServiceName is the trimmed row 1 only. When row 1 is blank it is filled from row 0
-                ' below, but sServiceName stays empty, so the names in the Select are matched only
-                ' against a non-blank row 1.
+                ' sServiceName is the trimmed row 1 only. When row 1 is blank it is filled from row
+                ' 0 below, but sServiceName stays empty, so the names in the Select are matched
+                ' only against a non-blank row 1.
                 sServiceName = Trim(ShowServices(1, nIndex))
                 If sServiceName = "" Or sServiceName = Nothing Then
                     ShowServices(1, nIndex) = ShowServices(0, nIndex)
@@ -441,9 +441,10 @@ Public Class Job1Service
                     End If
                 End If
                 ' Single-line example "<TI>30</TI>": the first ">" is at 4, so the tag is "TI" and
-                ' the rest is "30</TI>". With nEndTagLen = 5 the slice "/TI" is taken from that rest;
-                ' it matches, sOpenTag is cleared and "30" is kept. Without a closing tag, sOpenTag
-                ' stays set and the text after the opening tag is dispatched as a partial value.
+                ' the rest is "30</TI>". With nEndTagLen = 5 the slice "/TI" is taken from that
+                ' rest; it matches, sOpenTag is cleared and "30" is kept. Without a closing tag,
+                ' sOpenTag stays set and the text after the opening tag is dispatched as a partial
+                ' value.
                 sOpenTag = sTagOnly
                 sL = Mid$(sL, nFirstGT + 1, Len(sL) - nFirstGT)
                 nEndTagLen = Len(sTagOnly) + 3
